@@ -1,5 +1,10 @@
-Module mTipos
+Public Module mTipos
 
+    ''' <summary>
+    ''' Marks a Short code as "none": INSERT and UPDATE store it as NULL, and readers return it for
+    ''' NULL or a missing row.
+    ''' </summary>
+    Public Const SHORT_VACIO As Short = -32768
 
     Public Enum TiposHorarioENUM As Byte
         Nulo = 0

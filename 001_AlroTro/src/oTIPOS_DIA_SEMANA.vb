@@ -63,7 +63,7 @@ Public Class oTIPOS_DIA_SEMANA
         INSERT(trs, mTipos.TiposDiaSemanaENUM.Jueves, "Jueves")
         INSERT(trs, mTipos.TiposDiaSemanaENUM.Viernes, "Viernes")
         INSERT(trs, mTipos.TiposDiaSemanaENUM.Sabado, "Sabado")
-        INSERT(trs, mTipos.TiposDiaSemanaENUM.Domingo_, "Domingo")
+        INSERT(trs, mTipos.TiposDiaSemanaENUM.Domingo2, "Domingo")
 
     End Sub
 End Class
