@@ -71,7 +71,7 @@ Public Class oTABLA_CALENDARIOS_TURNOS
 
     End Sub
 
-    Public Shared Sub UPDATE(ByVal trs As SqlTransaction, ByVal codigo As Short, ByVal fecha As Byte, ByVal descripcion As String, ByVal hora_entrada_anterior As Date, ByVal hora_inicia_entrada As Date, ByVal hora_entrada As Date, ByVal hora_termina_entrada As Date, ByVal hora_inicia_salida As Date, ByVal hora_salida As Date, ByVal hora_termina_salida As Short)
+    Public Shared Sub UPDATE(ByVal trs As SqlTransaction, ByVal codigo As Integer, ByVal fecha As Date, ByVal descripcion As String, ByVal hora_entrada_anterior As Date, ByVal hora_inicia_entrada As Date, ByVal hora_entrada As Date, ByVal hora_termina_entrada As Date, ByVal hora_inicia_salida As Date, ByVal hora_salida As Date, ByVal hora_termina_salida As Date)
 
         ' The row is found by its old entry time because HORA_ENTRADA is both part of the lookup
         ' and one of the columns being SET. Matching on @HORA_ENTRADA would miss the row whenever
@@ -100,7 +100,7 @@ Public Class oTABLA_CALENDARIOS_TURNOS
     ''' The query runs on its own connection, outside any caller's transaction. Under the default
     ''' READ COMMITTED level it can wait on rows that an open transaction on this table has locked.
     ''' </summary>
-    Public Shared Function EXISTE(ByVal codigo As Short, ByVal fecha As Byte, ByVal hora_entrada As Short, ByVal hora_salida As Short) As Boolean
+    Public Shared Function EXISTE(ByVal codigo As Integer, ByVal fecha As Date, ByVal hora_entrada As Date, ByVal hora_salida As Date) As Boolean
 
         Using cnn As SqlConnection = New SqlConnection(Module1.CADENA_CONEXION_SQLSERVER)
             cnn.Open()
@@ -130,7 +130,7 @@ Public Class oTABLA_CALENDARIOS_TURNOS
     ''' Every row matching CODIGO, FECHA and HORA_ENTRADA is removed, because nothing keeps that
     ''' combination unique.
     ''' </summary>
-    Public Shared Sub DELETE(ByVal trs As SqlTransaction, ByVal codigo As Short, ByVal fecha As mTipos.TiposDiaSemanaENUM, ByVal hora_entrada As Short)
+    Public Shared Sub DELETE(ByVal trs As SqlTransaction, ByVal codigo As Integer, ByVal fecha As Date, ByVal hora_entrada As Date)
 
         Using cmd As SqlCommand = New SqlCommand("DELETE FROM TABLA_CALENDARIOS_TURNOS WHERE CODIGO = @CODIGO AND FECHA = @FECHA AND HORA_ENTRADA = @HORA_ENTRADA", trs.Connection, trs)
             cmd.Parameters.AddWithValue("@CODIGO", codigo)
