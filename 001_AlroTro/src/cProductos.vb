@@ -167,11 +167,11 @@ Public Class oTABLA_RELOJES
                     Dim dr As SqlClient.SqlDataReader = cmd.ExecuteReader
                     Dim resultado As Integer
 
-                    If dr.Read Then
+                    If dr.Read AndAlso dr(0) IsNot DBNull.Value Then
                         resultado = CInt(dr(0))
                     Else
-                        ' Short.MinValue-style sentinel: Integer.MinValue when the clock code does
-                        ' not exist.
+                        ' Integer.MinValue, the "no port" that INSERT stores as NULL, also when the
+                        ' clock code does not exist.
                         resultado = Integer.MinValue
                     End If
 

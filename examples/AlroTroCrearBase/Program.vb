@@ -6,7 +6,7 @@
 ''' where each RELOJ is "CODIGO;DESCRIPCION;IP;PUERTO;TIPO", TIPO being ZK or Anviz and an empty
 ''' PUERTO a clock with no port.
 ''' </summary>
-Module Program
+Public Module Program
     Function Main(args As String()) As Integer
         If args.Length < 7 Then
             Console.WriteLine("Uso: AlroTroCrearBase SERVIDOR INSTANCIA LOGIN PASSWORD BASE CARPETA EMPRESA [""CODIGO;DESCRIPCION;IP;PUERTO;ZK|Anviz"" ...]")

@@ -109,7 +109,8 @@ Module Traductor
             t.RemoveRange(1, 2)
         End If
 
-        For i = 0 To t.Count - 2
+        ' Backwards, so that what a rewrite removes lies behind the loop.
+        For i = t.Count - 4 To 0 Step -1
             If t(i + 1).Texto <> "(" OrElse t(i).Tipo <> Clase.Nombre Then Continue For
             Select Case t(i).Texto.ToUpperInvariant()
                 Case "LEFT", "RIGHT", "STR" : t(i).Texto = "T" & t(i).Texto.ToUpperInvariant()
@@ -232,7 +233,7 @@ Module Traductor
         Dim m As Match
         m = Regex.Match(mensaje, "no such table: (?:\w+\.)?(\S+)")
         If m.Success Then Return New ErrorSql(208, "Invalid object name '" & m.Groups(1).Value & "'.")
-        m = Regex.Match(mensaje, "no such column: (?:\S+\.)?(\S+)")
+        m = Regex.Match(mensaje, "(?:no such column: (?:\S+\.)?|has no column named )(\S+)")
         If m.Success Then Return New ErrorSql(207, "Invalid column name '" & m.Groups(1).Value & "'.")
         m = Regex.Match(mensaje, "(?:UNIQUE|PRIMARY KEY) constraint failed: (\w+)\.")
         If m.Success Then Return New ErrorSql(2627, "Violation of PRIMARY KEY constraint 'PK_" & m.Groups(1).Value & "'. Cannot insert duplicate key in object 'dbo." & m.Groups(1).Value & "'.")
