@@ -76,6 +76,9 @@ Module Module1
             End
         End Try
 
+        ' Every insert writes the user, the one the monitor runs as.
+        USUARIO = Environment.UserName
+
         Try
             ' Any exception that escapes the main window ends up here. After the message is shown,
             ' Main returns and the application ends.

@@ -22,6 +22,8 @@ Partial Class frmBuscar_tabla_relojes
     'No lo modifique con el editor de código.
     <System.Diagnostics.DebuggerStepThrough()>
     Private Sub InitializeComponent()
+    Me.StatusStrip1 = New System.Windows.Forms.StatusStrip()
+    Me.ToolStripStatusLabel1 = New System.Windows.Forms.ToolStripStatusLabel()
     Me.ToolStripStatusLabel2 = New System.Windows.Forms.ToolStripStatusLabel()
     Me.RegistrosToolStripStatusLabel = New System.Windows.Forms.ToolStripStatusLabel()
     Me.lv = New System.Windows.Forms.ListView()
@@ -32,8 +34,25 @@ Partial Class frmBuscar_tabla_relojes
     Me.Panel1 = New System.Windows.Forms.Panel()
     Me.Label3 = New System.Windows.Forms.Label()
     Me.Panel3 = New System.Windows.Forms.Panel()
+    Me.StatusStrip1.SuspendLayout()
     Me.Panel1.SuspendLayout()
     Me.SuspendLayout()
+    '
+    'StatusStrip1
+    '
+    Me.StatusStrip1.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ToolStripStatusLabel1, Me.ToolStripStatusLabel2, Me.RegistrosToolStripStatusLabel})
+    Me.StatusStrip1.Location = New System.Drawing.Point(0, 498)
+    Me.StatusStrip1.Name = "StatusStrip1"
+    Me.StatusStrip1.Size = New System.Drawing.Size(634, 24)
+    Me.StatusStrip1.TabIndex = 15
+    Me.StatusStrip1.Text = "StatusStrip1"
+    '
+    'ToolStripStatusLabel1
+    '
+    Me.ToolStripStatusLabel1.BackColor = System.Drawing.SystemColors.Control
+    Me.ToolStripStatusLabel1.Name = "ToolStripStatusLabel1"
+    Me.ToolStripStatusLabel1.Size = New System.Drawing.Size(68, 19)
+    Me.ToolStripStatusLabel1.Text = "ESC -> Salir"
     '
     'ToolStripStatusLabel2
     '
@@ -133,14 +152,18 @@ Partial Class frmBuscar_tabla_relojes
     Me.ClientSize = New System.Drawing.Size(634, 522)
     Me.Controls.Add(Me.Panel2)
     Me.Controls.Add(Me.lv)
+    Me.Controls.Add(Me.StatusStrip1)
     Me.Controls.Add(Me.Panel1)
     Me.KeyPreview = True
     Me.Name = "frmBuscar_tabla_calendarios"
     Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterParent
     Me.Text = "Calendarios"
+    Me.StatusStrip1.ResumeLayout(False)
+    Me.StatusStrip1.PerformLayout()
     Me.Panel1.ResumeLayout(False)
     Me.Panel1.PerformLayout()
     Me.ResumeLayout(False)
+    Me.PerformLayout()
 
 End Sub
 

@@ -52,6 +52,21 @@ Public Class frmMonitor
         End If
     End Sub
 
+    ''' <summary>
+    ''' A click on the clock count picks a clock to add to this monitor's list.
+    ''' </summary>
+    Private Sub ListaRelojesToolStripStatusLabel1_Click(sender As Object, e As EventArgs) Handles ListaRelojesToolStripStatusLabel1.Click
+        With frmBuscar_tabla_relojes
+            .ShowDialog()
+            If Not .CANCELADO AndAlso Not oConfiguracionLocalTP_M.LISTA_RELOJES.Contains(.CODIGO) Then
+                oConfiguracionLocalTP_M.LISTA_RELOJES = oConfiguracionLocalTP_M.LISTA_RELOJES.Concat({ .CODIGO}).ToList()
+                oConfiguracionLocalTP_M.Grabar()
+                Form1_Load(sender, e)
+            End If
+            .Dispose()
+        End With
+    End Sub
+
     Private Sub Timer1_Tick(sender As Object, e As EventArgs) Handles Timer1.Tick
 
         ' This guard is needed because the download loops call Application.DoEvents, which lets
@@ -266,7 +281,7 @@ Public Class frmMonitor
                     Case 1
                         dr.TIPO_FICHADA = AlroTro.mTipos.TiposFichadaENUM.SALIDA
                     Case Else
-                        dr.TIPO_FICHADA = AlroTro.mTipos.TiposFichadaENUM.TODOS_O_INDISTINTOS
+                        dr.TIPO_FICHADA = AlroTro.mTipos.TiposFichadaENUM.Inesperado
                 End Select
 
                 ' EXISTE is fixed here at download time. GrabarFichadas inserts only the rows
@@ -424,7 +439,7 @@ Public Class frmMonitor
                         Case &H81
                             dr.TIPO_FICHADA = AlroTro.mTipos.TiposFichadaENUM.SALIDA
                         Case Else
-                            dr.TIPO_FICHADA = AlroTro.mTipos.TiposFichadaENUM.TODOS_O_INDISTINTOS
+                            dr.TIPO_FICHADA = AlroTro.mTipos.TiposFichadaENUM.Inesperado
                     End Select
 
                     If oMOVIMIENTOS_FICHADAS.EXISTE(dr.LEGAJO, fecha_hora) = False Then
@@ -497,7 +512,7 @@ Public Class frmMonitor
 
                             If dr.EXISTE = False Then
 
-                                AlroTro.oMOVIMIENTOS_FICHADAS.INSERT(TR, dr.LEGAJO, dr.FECHA_HORA, dr.TIPO_FICHADA, TiposRegistroFichadaENUM.FICHADA, "")
+                                AlroTro.oMOVIMIENTOS_FICHADAS.INSERT(TR, dr.LEGAJO, dr.FECHA_HORA, dr.TIPO_FICHADA, TiposRegistroFichadaENUM.Automatico, "")
                                 ficahdas_registradas = ficahdas_registradas + 1
                             End If
 
