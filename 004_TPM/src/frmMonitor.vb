@@ -58,6 +58,8 @@ Public Class frmMonitor
     Private Sub ListaRelojesToolStripStatusLabel1_Click(sender As Object, e As EventArgs) Handles ListaRelojesToolStripStatusLabel1.Click
         With frmBuscar_tabla_relojes
             .ShowDialog()
+            ' The picker ends its dialog by hiding itself, and Mono then leaves this window disabled.
+            Me.Enabled = True
             If Not .CANCELADO AndAlso Not oConfiguracionLocalTP_M.LISTA_RELOJES.Contains(.CODIGO) Then
                 oConfiguracionLocalTP_M.LISTA_RELOJES = oConfiguracionLocalTP_M.LISTA_RELOJES.Concat({ .CODIGO}).ToList()
                 oConfiguracionLocalTP_M.Grabar()

@@ -172,12 +172,13 @@ Public Class Motor
                 Case "TIME" : c.Tipo = TipoColumna.Hora
                 Case "INT", "INTEGER"
                 Case Else
-                    Dim valor = filas.Select(Function(f) f(i)).FirstOrDefault(Function(v) Not TypeOf v Is DBNull)
+                    Dim indice = i
+                    Dim valor = filas.Select(Function(f) f(indice)).FirstOrDefault(Function(v) Not TypeOf v Is DBNull)
                     If TypeOf valor Is String Then
                         c.Tipo = TipoColumna.Texto
                     ElseIf TypeOf valor Is Double Then
                         c.Tipo = TipoColumna.Real : c.Largo = 8
-                    ElseIf filas.Any(Function(f) TypeOf f(i) Is Long AndAlso (CLng(f(i)) > Integer.MaxValue OrElse CLng(f(i)) < Integer.MinValue)) Then
+                    ElseIf filas.Any(Function(f) TypeOf f(indice) Is Long AndAlso (CLng(f(indice)) > Integer.MaxValue OrElse CLng(f(indice)) < Integer.MinValue)) Then
                         c.Largo = 8
                     End If
             End Select

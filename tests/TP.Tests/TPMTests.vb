@@ -206,6 +206,7 @@ Public Class TPMTests
         Using ventana = Monitor(1), selector As New Vigia("frmBuscar_tabla_relojes", elegir)
             Control(Of StatusStrip)(ventana, "ss").Items("ListaRelojesToolStripStatusLabel1").PerformClick()
             Assert.Equal("2 RELOJES", Etiqueta(ventana, "ss", "ListaRelojesToolStripStatusLabel1"))
+            Assert.True(ventana.Enabled)
         End Using
         oConfiguracionLocalTP_M.Init()
         Assert.Equal(New List(Of Short) From {1, 2}, oConfiguracionLocalTP_M.LISTA_RELOJES)
