@@ -17,6 +17,7 @@ Public Class frmMonitor
     Private proceso_lectura_fichadas_activo As Boolean = False
 
     Private cerrar_programa As Boolean = False
+    Private en_bandeja As Boolean = False
 
     Private axCZKEM1 As New zkemkeeper.CZKEM
     Private lista_relojes As List(Of Short)
@@ -158,10 +159,12 @@ Public Class frmMonitor
     End Sub
 
     Private Sub frmMonitor_Resize(sender As Object, e As EventArgs) Handles Me.Resize
-        ' Minimizing hides the form and leaves only the tray icon. A double click on the icon
-        ' restores it.
-        If Me.WindowState = FormWindowState.Minimized Then
+        ' Minimizing hides the form and leaves only the tray icon, once: while the monitor is in the
+        ' tray, a Resize that still reads Minimized (Mono raises one from Show on restoring) does
+        ' not hide it again. A double click on the icon restores it.
+        If Me.WindowState = FormWindowState.Minimized AndAlso Not en_bandeja Then
 
+            en_bandeja = True
             NotifyIcon1.Visible = True
             Me.Hide()
 
@@ -176,6 +179,7 @@ Public Class frmMonitor
         Me.Show()
         Me.WindowState = FormWindowState.Normal
         NotifyIcon1.Visible = False
+        en_bandeja = False
 
     End Sub
 

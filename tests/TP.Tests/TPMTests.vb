@@ -221,6 +221,12 @@ Public Class TPMTests
                 Application.DoEvents()
             Loop
             Assert.False(ventana.Visible)
+
+            ' A double click on the tray icon brings it back.
+            Evento(ventana, "NotifyIcon1_MouseDoubleClick", ventana, New MouseEventArgs(MouseButtons.Left, 2, 0, 0, 0))
+            Application.DoEvents()
+            Assert.True(ventana.Visible)
+            Assert.Equal(FormWindowState.Normal, ventana.WindowState)
         End Using
     End Sub
 
