@@ -32,21 +32,20 @@ Public Class frmBase_datos_buscar
     End Sub
 
     ''' <summary>
-    ''' Keeps the location in the local configuration and as the connection, and closes only when
-    ''' the database is there.
+    ''' Sets the location as the connection and, only once the database is found there, keeps it in
+    ''' the local configuration and closes; a refused or failing attempt leaves the file as it was.
     ''' </summary>
     Private Sub Aceptar()
-        oConfiguracionLocalTP_M.SERVIDOR_SQLSERVER = txtServidor.Text
-        oConfiguracionLocalTP_M.INSTANCIA_SQLSERVER = txtInstancia.Text
-        oConfiguracionLocalTP_M.LOGIN_NAME_SQLSERVER = txtLogin.Text
-        oConfiguracionLocalTP_M.PASSWORD_SQLSERVER = txtPassword.Text
-        oConfiguracionLocalTP_M.NOMBRE_BASE_DATOS = txtBaseDatos.Text
-        oConfiguracionLocalTP_M.Grabar()
-
         ParametrosConexionBaseDatos(txtServidor.Text, txtInstancia.Text, txtLogin.Text, txtPassword.Text, txtBaseDatos.Text)
 
         Try
             If mTP.EXISTE_DATABASE(SERVIDOR_SQLSERVER, INSTANCIA_SQLSERVER, LOGIN_NAME_SQLSERVER, PASSWORD_SQLSERVER) Then
+                oConfiguracionLocalTP_M.SERVIDOR_SQLSERVER = txtServidor.Text
+                oConfiguracionLocalTP_M.INSTANCIA_SQLSERVER = txtInstancia.Text
+                oConfiguracionLocalTP_M.LOGIN_NAME_SQLSERVER = txtLogin.Text
+                oConfiguracionLocalTP_M.PASSWORD_SQLSERVER = txtPassword.Text
+                oConfiguracionLocalTP_M.NOMBRE_BASE_DATOS = txtBaseDatos.Text
+                oConfiguracionLocalTP_M.Grabar()
                 cancelado = False
                 Me.Hide()
             Else

@@ -65,6 +65,7 @@ Public Class TPMTests
 
     <Fact>
     Public Sub Base_de_datos_se_guarda_solo_donde_existe()
+        Dim antes = {oConfiguracionLocalTP_M.SERVIDOR_SQLSERVER, oConfiguracionLocalTP_M.LOGIN_NAME_SQLSERVER, oConfiguracionLocalTP_M.NOMBRE_BASE_DATOS}
         Using ventana As New frmBase_datos_buscar, mensajes As New Vigia()
             ventana.Show()
             Control(Of TextBox)(ventana, "txtServidor").Text = SERVIDOR
@@ -76,6 +77,9 @@ Public Class TPMTests
             Assert.True(ventana.Visible)
             Assert.True(ventana.cancelado)
             Assert.Contains("no contiene la base de datos NO_EXISTE", Assert.Single(mensajes.Textos))
+            ' The refused location is not kept.
+            oConfiguracionLocalTP_M.Init()
+            Assert.Equal(antes, {oConfiguracionLocalTP_M.SERVIDOR_SQLSERVER, oConfiguracionLocalTP_M.LOGIN_NAME_SQLSERVER, oConfiguracionLocalTP_M.NOMBRE_BASE_DATOS})
 
             Control(Of TextBox)(ventana, "txtBaseDatos").Text = base
             Tecla(ventana, Keys.Return)
