@@ -85,11 +85,12 @@ Public Module mTP
         End Using
     End Sub
     Public Sub CAMBIAR_PASSWORD_LOGIN(nombre_servidor As String, nombre_instancia As String, login_name As String, password As String)
-        Dim cadena_conexion As String = "Server=" & nombre_servidor & "\" & nombre_instancia & ";Initial Catalog = master; User ID =" & login_name & "; Password =" & password
+        Dim cadena_conexion As String = "Server=" & nombre_servidor & "\" & nombre_instancia & ";Initial Catalog = master; User ID =" & LOGIN_NAME_SQLSERVER & "; Password =" & PASSWORD_SQLSERVER
 
         Dim sql As String
 
-        ' The login name and the password are used both to connect and in ALTER LOGIN.
+        ' Connects to master as the current connection does (LOGIN_NAME_SQLSERVER and
+        ' PASSWORD_SQLSERVER, set by ParametrosConexionBaseDatos); ALTER LOGIN sets login_name's new password.
         sql = "USE MASTER; ALTER LOGIN [" & Replace(login_name, "]", "]]") & "] WITH PASSWORD = N'" & Replace(password, "'", "''") & "'"
         Using cnn As New SqlConnection(cadena_conexion)
             cnn.Open()

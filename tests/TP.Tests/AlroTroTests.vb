@@ -36,10 +36,19 @@ Public Class AlroTroTests
         mTP.BACKUP_DATABASE(carpeta)
         Assert.True(File.Exists(Path.Combine(carpeta, base & "_" & Format(Date.Today, "yyyyMMdd") & ".BAK")))
 
-        mTP.CAMBIAR_PASSWORD_LOGIN(SERVIDOR, INSTANCIA, LOGIN, PASSWORD)
-        Assert.True(mTP.EXISTE_DATABASE(SERVIDOR, INSTANCIA, LOGIN, PASSWORD))
-        Dim rechazo = Assert.Throws(Of SqlException)(Function() mTP.EXISTE_DATABASE(SERVIDOR, INSTANCIA, LOGIN, PASSWORD & "x"))
-        Assert.Equal(18456, rechazo.Number)
+        Try
+            mTP.CAMBIAR_PASSWORD_LOGIN(SERVIDOR, INSTANCIA, LOGIN, "Nueva#Clave2")
+            Assert.True(mTP.EXISTE_DATABASE(SERVIDOR, INSTANCIA, LOGIN, "Nueva#Clave2"))
+            ' Pooled connections stay logged in with the old password, as on SQL Server.
+            SqlConnection.ClearAllPools()
+            Dim rechazo = Assert.Throws(Of SqlException)(Function() mTP.EXISTE_DATABASE(SERVIDOR, INSTANCIA, LOGIN, PASSWORD))
+            Assert.Equal(18456, rechazo.Number)
+        Finally
+            ' Back to the password that later tests log in with.
+            ParametrosConexionBaseDatos(SERVIDOR, INSTANCIA, LOGIN, "Nueva#Clave2", base)
+            mTP.CAMBIAR_PASSWORD_LOGIN(SERVIDOR, INSTANCIA, LOGIN, PASSWORD)
+            ParametrosConexionBaseDatos(SERVIDOR, INSTANCIA, LOGIN, PASSWORD, base)
+        End Try
     End Sub
 
     <Fact>
