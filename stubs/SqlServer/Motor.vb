@@ -87,6 +87,19 @@ Public Class Motor
             Return New Resultado
         End If
 
+        m = Regex.Match(sentencia, "^ALTER\s+TABLE\s+\[?(\w+)\]?\s+DROP\s+COLUMN\s+\[?(\w+)\]?\s*$", RegexOptions.IgnoreCase)
+        If m.Success Then
+            ' SQLite refuses to drop a column that a trigger uses, so the column's day-only triggers
+            ' go first. A rename rewrites the column in their bodies but not in their names, so they
+            ' are found by the column their WHEN names now.
+            Dim cuando As New Regex("\bWHEN\s+NEW\.(""?)" & Regex.Escape(m.Groups(2).Value) & "\1\s", RegexOptions.IgnoreCase)
+            Dim disparadores = Correr("SELECT name, sql FROM sqlite_master WHERE type = 'trigger' AND tbl_name = @TABLA COLLATE NOCASE",
+                                      New Dictionary(Of String, Object) From {{"@TABLA", m.Groups(1).Value}})
+            For Each fila In disparadores.Filas.Where(Function(f) cuando.IsMatch(CStr(f(1))))
+                Correr("DROP TRIGGER [" & CStr(fila(0)) & "]", Nothing)
+            Next
+        End If
+
         Dim traducidas = Traductor.Traducir(sentencia)
         Dim resultado = Correr(traducidas(0), parametros)
         For i = 1 To traducidas.Count - 1

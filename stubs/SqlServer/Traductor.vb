@@ -150,9 +150,6 @@ Module Traductor
         ElseIf primero = "ALTER" AndAlso t(1).Es("TABLE") AndAlso t(3).Es("ADD") Then
             t.Insert(4, New Pieza("COLUMN", Clase.Nombre))
             Columnas(t, t(2).Texto, 5, t.Count, despues)
-        ElseIf primero = "ALTER" AndAlso t(1).Es("TABLE") AndAlso t(3).Es("DROP") AndAlso t(4).Es("COLUMN") Then
-            Dim previas = DisparadoresFecha(t(2).Texto, t(5).Texto).Select(Function(d) "DROP TRIGGER IF EXISTS " & d)
-            Return previas.Concat({String.Join(" ", t.Select(Function(p) p.Texto))}).Reverse().ToList()
         ElseIf primero = "SP_RENAME" Then
             Dim partes = Literal(t(1).Texto).Split("."c)
             Return New List(Of String) From {"ALTER TABLE [" & partes(0) & "] RENAME COLUMN [" & partes(1) & "] TO [" & Literal(t(3).Texto) & "]"}

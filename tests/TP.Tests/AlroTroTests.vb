@@ -56,17 +56,21 @@ Public Class AlroTroTests
         EnTransaccion(Sub(trs)
                           ALTER_TABLE_ADD_COLUMN(trs, "TABLA_AREAS", "NOTA", "NVARCHAR(50) NULL")
                           ALTER_TABLE_RENAME_COLUMN(trs, "TABLA_AREAS", "NOTA", "NOTAS")
+                          ALTER_TABLE_ADD_COLUMN(trs, "TABLA_AREAS", "F_REVISION", "DATE NULL")
+                          ALTER_TABLE_RENAME_COLUMN(trs, "TABLA_AREAS", "F_REVISION", "F_CONTROL")
                       End Sub)
         Assert.Contains("NOTAS", Tabla("SELECT * FROM TABLA_AREAS").Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName))
 
         EnTransaccion(Sub(trs)
                           ALTER_TABLE_DROP_COLUMN(trs, "TABLA_AREAS", "NOTAS")
+                          ALTER_TABLE_DROP_COLUMN(trs, "TABLA_AREAS", "F_CONTROL")
                           DROP_COLUMN(trs, "TABLA_AREAS", "USUARIO")
                           DROP_TABLE(trs, "TABLA_CONVENIOS")
                       End Sub)
         Dim columnas = Tabla("SELECT * FROM TABLA_AREAS").Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName).ToList()
         Assert.DoesNotContain("NOTAS", columnas)
         Assert.DoesNotContain("USUARIO", columnas)
+        Assert.DoesNotContain("F_CONTROL", columnas)
         Assert.Equal(208, Assert.Throws(Of SqlException)(Function() Tabla("SELECT * FROM TABLA_CONVENIOS")).Number)
     End Sub
 
