@@ -44,10 +44,11 @@ Public Class AlroTroTests
             Dim rechazo = Assert.Throws(Of SqlException)(Function() mTP.EXISTE_DATABASE(SERVIDOR, INSTANCIA, LOGIN, PASSWORD))
             Assert.Equal(18456, rechazo.Number)
         Finally
-            ' Back to the password that later tests log in with.
+            ' Back to the password that later tests log in with; the pool forgets the refusal it keeps.
             ParametrosConexionBaseDatos(SERVIDOR, INSTANCIA, LOGIN, "Nueva#Clave2", base)
             mTP.CAMBIAR_PASSWORD_LOGIN(SERVIDOR, INSTANCIA, LOGIN, PASSWORD)
             ParametrosConexionBaseDatos(SERVIDOR, INSTANCIA, LOGIN, PASSWORD, base)
+            SqlConnection.ClearAllPools()
         End Try
     End Sub
 
