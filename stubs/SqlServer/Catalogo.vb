@@ -41,7 +41,8 @@ Module Catalogo
 
     Public Function LoginValido(login As String, password As String) As Boolean
         Using cn = Abrir(ARCHIVO_MASTER)
-            Return CStr(Ejecutar(cn, "SELECT PASSWORD FROM SYSLOGINS WHERE NAME = @L", "@L", login)) = password
+            Dim guardada = Ejecutar(cn, "SELECT PASSWORD FROM SYSLOGINS WHERE NAME = @L", "@L", login)
+            Return guardada IsNot Nothing AndAlso CStr(guardada) = password
         End Using
     End Function
 

@@ -36,6 +36,9 @@ Public Class AlroTroTests
         mTP.BACKUP_DATABASE(carpeta)
         Assert.True(File.Exists(Path.Combine(carpeta, base & "_" & Format(Date.Today, "yyyyMMdd") & ".BAK")))
 
+        ' A login the server does not know is refused, even with an empty password.
+        Assert.Equal(18456, Assert.Throws(Of SqlException)(Function() mTP.EXISTE_DATABASE(SERVIDOR, INSTANCIA, "NO_EXISTE", "")).Number)
+
         Try
             mTP.CAMBIAR_PASSWORD_LOGIN(SERVIDOR, INSTANCIA, LOGIN, "Nueva#Clave2")
             Assert.True(mTP.EXISTE_DATABASE(SERVIDOR, INSTANCIA, LOGIN, "Nueva#Clave2"))
