@@ -164,6 +164,7 @@ Public Class oTABLA_CALENDARIOS
             & "TOPE_HORAS_EXTRAS REAL, " _
             & "DESCONTAR_MINUTOS SMALLINT, " _
             & "TIPO_HORA_FIN_SEMANA TINYINT, " _
+            & "FERIADOS_HORAS_EXTRAS BIT DEFAULT 0, " _
             & "F_ALTA DATETIME, " _
             & "F_MODI DATETIME, " _
             & "USUARIO NVARCHAR(30), " _
@@ -487,7 +488,7 @@ Public Class oTABLA_LICENCIAS
 
     Public Shared Sub UPDATE(ByVal trs As SqlTransaction, ByVal codigo As Short, ByVal descripcion As String, ByVal acumula_ausencias As Boolean)
 
-        Using cmd As SqlCommand = New SqlCommand("UPDATE TABLA_LICENCIAS SET DESCRIPCION = @DESCRIPCION, ACUMULA_AUSENCIAS = @ACUMULA_AUSENCIAS WHERE CODIGO = @CODIGO", trs.Connection, trs)
+        Using cmd As SqlCommand = New SqlCommand("UPDATE TABLA_LICENCIAS SET DESCRIPCION = @DESCRIPCION, ACUMULA_AUSENCIAS = @ACUMULA_AUSENCIAS, F_MODI = @F_MODI, USUARIO = @USUARIO WHERE CODIGO = @CODIGO", trs.Connection, trs)
             cmd.Parameters.AddWithValue("@CODIGO", codigo)
             cmd.Parameters.AddWithValue("@DESCRIPCION", descripcion)
             cmd.Parameters.AddWithValue("@ACUMULA_AUSENCIAS", acumula_ausencias)

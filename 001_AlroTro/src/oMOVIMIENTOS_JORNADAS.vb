@@ -57,7 +57,7 @@ Public Class oMOVIMIENTOS_JORNADAS
                              ByVal horas_100 As Decimal, ByVal observaciones As String)
 
         Using cmd = New SqlCommand("INSERT INTO MOVIMIENTOS_JORNADAS " & _
-                                   "(LEGAJO, FECHA, DESCRIPCION_HORARIO, HORAS_NORMALES, HORAS_SIMPLES, HORAS_50, HORAS_100, OBSERVACIONES, F_ALTA, USUARIO) VALUES " & _
+                                   "(LEGAJO, FECHA, DESCRIPCION_HORARIO, HORAS_N, HORAS_S, HORAS_50, HORAS_100, OBSERVACIONES, F_ALTA, USUARIO) VALUES " & _
                                    "(@LEGAJO, @FECHA, @DESCRIPCION_HORARIO, @HORAS_NORMALES, @HORAS_SIMPLES, @HORAS_50, @HORAS_100, @OBSERVACIONES, @F_ALTA, @USUARIO)", trs.Connection, trs)
             cmd.Parameters.AddWithValue("@LEGAJO", legajo)
             cmd.Parameters.AddWithValue("@FECHA", fecha)
@@ -83,8 +83,8 @@ Public Class oMOVIMIENTOS_JORNADAS
 
         Using cmd = New SqlCommand("UPDATE MOVIMIENTOS_JORNADAS SET " & _
                                    "DESCRIPCION_HORARIO = @DESCRIPCION_HORARIO, " & _
-                                   "HORAS_NORMALES = @HORAS_NORMALES, " & _
-                                   "HORAS_SIMPLES = @HORAS_SIMPLES, " & _
+                                   "HORAS_N = @HORAS_NORMALES, " & _
+                                   "HORAS_S = @HORAS_SIMPLES, " & _
                                    "HORAS_50 = @HORAS_50, " & _
                                    "HORAS_100 = @HORAS_100, " & _
                                    "OBSERVACIONES = @OBSERVACIONES, " & _
@@ -183,13 +183,13 @@ Public Class oMOVIMIENTOS_JORNADAS
     ''' and when the stored description is NULL. If several rows match, the first one read is
     ''' returned.
     ''' </summary>
-    Public Shared ReadOnly Property DESCRIPCION_HORARIO(ByVal codigo As Short, ByVal fecha As Date) As String
+    Public Shared ReadOnly Property DESCRIPCION_HORARIO(ByVal legajo As String, ByVal fecha As Date) As String
         Get
 
             Using cnn As New SqlConnection(CADENA_CONEXION_SQLSERVER)
                 cnn.Open()
                 Using cmd As New SqlCommand("SELECT DESCRIPCION_HORARIO FROM MOVIMIENTOS_JORNADAS WHERE LEGAJO = @LEGAJO AND FECHA = @FECHA", cnn)
-                    cmd.Parameters.AddWithValue("@LEGAJO", codigo)
+                    cmd.Parameters.AddWithValue("@LEGAJO", legajo)
                     cmd.Parameters.AddWithValue("@FECHA", fecha)
 
                     Dim dr As SqlClient.SqlDataReader = cmd.ExecuteReader

@@ -93,10 +93,17 @@ Public Class oTABLA_LEGAJOS
             cmd.Parameters.AddWithValue("@NUMERO_DOCUMENTO", numero_documento)
             cmd.Parameters.AddWithValue("@TIPO_SEXO", tipo_sexo)
             cmd.Parameters.AddWithValue("@CONTABILIZAR_HORAS_EXTRAS", contabilizar_horas_extras)
-            ' Unlike INSERT, the area and group codes go in as given, so an empty string is stored
-            ' as an empty string, not as NULL.
-            cmd.Parameters.AddWithValue("@CODIGO_AREA", codigo_area)
-            cmd.Parameters.AddWithValue("@CODIGO_GRUPO", codigo_grupo)
+            ' As in INSERT, an empty or Nothing area or group code is stored as NULL.
+            If codigo_area <> "" Then
+                cmd.Parameters.AddWithValue("@CODIGO_AREA", codigo_area)
+            Else
+                cmd.Parameters.AddWithValue("@CODIGO_AREA", DBNull.Value)
+            End If
+            If codigo_grupo <> "" Then
+                cmd.Parameters.AddWithValue("@CODIGO_GRUPO", codigo_grupo)
+            Else
+                cmd.Parameters.AddWithValue("@CODIGO_GRUPO", DBNull.Value)
+            End If
             If codigo_reloj <> -32768 Then
                 cmd.Parameters.AddWithValue("@CODIGO_RELOJ", codigo_reloj)
             Else

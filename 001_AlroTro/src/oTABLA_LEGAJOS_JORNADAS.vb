@@ -28,6 +28,9 @@ Public Class oTABLA_LEGAJOS_JORNADAS
       FECHA DATETIME NOT NULL, 
       CODIGO_HORARIO INT, 
       DESCRIPCION_HORARIO NVARCHAR(50), 
+      HORAS_MINIMAS REAL, 
+      HORAS_EXTRAS_SIMPLES REAL, 
+      DESCONTAR_MINUTOS SMALLINT, 
       F_ALTA DATETIME, 
       F_MODI DATETIME, 
       USUARIO NVARCHAR(30))"
@@ -89,11 +92,12 @@ Public Class oTABLA_LEGAJOS_JORNADAS
     Next
   End Sub
 
-  Public Shared Sub UPDATE(ByVal trs As SqlTransaction, ByVal fecha As Date, ByVal tipo_horario As mTipos.TiposHorarioENUM, ByVal codigo_horario As Short, ByVal descripcion_horario As String, ByVal horas_minimas As Decimal, ByVal horas_extras_simples As Decimal, ByVal descontar_minutos As Short)
-    Dim SQL As String = "INSERT INTO TABLA_LEGAJOS_JORNADAS SET CODIGO_HORARIO = @CODIGO_HORARIO, DESCRIPCION_HORARIO = @DESCRIPCION_HORARIO, " & _
+  Public Shared Sub UPDATE(ByVal trs As SqlTransaction, ByVal legajo As String, ByVal fecha As Date, ByVal tipo_horario As mTipos.TiposHorarioENUM, ByVal codigo_horario As Short, ByVal descripcion_horario As String, ByVal horas_minimas As Decimal, ByVal horas_extras_simples As Decimal, ByVal descontar_minutos As Short)
+    Dim SQL As String = "UPDATE TABLA_LEGAJOS_JORNADAS SET CODIGO_HORARIO = @CODIGO_HORARIO, DESCRIPCION_HORARIO = @DESCRIPCION_HORARIO, " & _
                         "HORAS_MINIMAS = @HORAS_MINIMAS, HORAS_EXTRAS_SIMPLES = @HORAS_EXTRAS_SIMPLES, DESCONTAR_MINUTOS = @DESCONTAR_MINUTOS, " & _
-                        "F_MODI = @F_MIDI, USUARIO = @USUARIO WHERE CODIGO = @CODIGO AND FECHA = @FECHA"
+                        "F_MODI = @F_MODI, USUARIO = @USUARIO WHERE LEGAJO = @LEGAJO AND FECHA = @FECHA"
     Using cmd As New SqlCommand(SQL, trs.Connection, trs)
+      cmd.Parameters.AddWithValue("@LEGAJO", legajo)
       cmd.Parameters.AddWithValue("@FECHA", fecha)
       ' Only mTipos.SHORT_VACIO becomes NULL.
       If codigo_horario <> mTipos.SHORT_VACIO Then
@@ -105,7 +109,7 @@ Public Class oTABLA_LEGAJOS_JORNADAS
       cmd.Parameters.AddWithValue("@HORAS_MINIMAS", horas_minimas)
       cmd.Parameters.AddWithValue("@HORAS_EXTRAS_SIMPLES", horas_extras_simples)
       cmd.Parameters.AddWithValue("@DESCONTAR_MINUTOS", descontar_minutos)
-      cmd.Parameters.AddWithValue("@F_ALTA", Date.Now)
+      cmd.Parameters.AddWithValue("@F_MODI", Date.Now)
       cmd.Parameters.AddWithValue("@USUARIO", USUARIO)
       cmd.ExecuteNonQuery()
     End Using
@@ -197,7 +201,7 @@ Public Class oTABLA_LEGAJOS_JORNADAS
     Get
       Using cn As New SqlConnection(CADENA_CONEXION_SQLSERVER)
         cn.Open()
-        Using cmd As New SqlCommand("SELECT LEGAJO_HORARIO FROM TABLA_LEGAJOS_JORNADAS WHERE LEGAJO = @LEGAJO AND FECHA = @FECHA", cn)
+        Using cmd As New SqlCommand("SELECT CODIGO_HORARIO FROM TABLA_LEGAJOS_JORNADAS WHERE LEGAJO = @LEGAJO AND FECHA = @FECHA", cn)
           cmd.Parameters.AddWithValue("@LEGAJO", legajo)
           cmd.Parameters.AddWithValue("@FECHA", fecha)
           Dim dr As SqlDataReader = cmd.ExecuteReader

@@ -88,6 +88,7 @@ Public Class AlroTroMovimientosTests
         Assert.True(oTABLA_CALENDARIOS.EXISTE(codigo, dia))
         Assert.Equal(1, oTABLA_CALENDARIOS.SELECT_COUNT())
         Assert.Equal(8D, oTABLA_CALENDARIOS.SELECT_HORAS_MINIMAS(codigo))
+        Assert.False(oTABLA_CALENDARIOS.SELECT_FERIADOS_LABORALBES(codigo))
         Assert.Equal("Horas extras", Tabla(oTABLA_CALENDARIOS.SQL).Rows(0)("DESCRIPCION_TIPO_HORA_FIN_SEMANA").ToString, ignoreCase:=True)
 
         EnTransaccion(Sub(trs) oTABLA_CALENDARIOS.UPDATE(trs, codigo, "General 2", 9, 2, 10, 15, TiposHoraFinSemanaENUM.HorasNormales))
@@ -112,6 +113,9 @@ Public Class AlroTroMovimientosTests
         Assert.Equal(SHORT_VACIO, oTABLA_CALENDARIOS_JORNADAS.CODIGO_HORARIO(1, dia.AddDays(1)))
         Assert.Equal(SHORT_VACIO, oTABLA_CALENDARIOS_JORNADAS.CODIGO_HORARIO(1, dia.AddDays(5)))
         Assert.Equal("Mañana", oTABLA_CALENDARIOS_JORNADAS.DESCRIPCION_HORARIO(1, dia))
+        EnTransaccion(Sub(trs) oTABLA_CALENDARIOS_JORNADAS.UPDATE(trs, 1, dia, 5, "Tarde", 7.5D, 1.5D, 10))
+        Assert.Equal(5S, oTABLA_CALENDARIOS_JORNADAS.CODIGO_HORARIO(1, dia))
+        Assert.Equal({7.5D, 1.5D}, {oTABLA_CALENDARIOS_JORNADAS.HORAS_MINIMAS(1, dia), oTABLA_CALENDARIOS_JORNADAS.SELECT_HORAS_EXTRAS_SIMPLES(1, dia)})
         ' The weekday comes from DATEPART(dw) with Monday as 1: 2026-12-14 is a Monday.
         Dim lista = Tabla(oTABLA_CALENDARIOS_JORNADAS.SQL & " ORDER BY FECHA")
         Assert.Equal(1, lista.Rows(0)("DIA_SEMANA"))
@@ -183,8 +187,9 @@ Public Class AlroTroMovimientosTests
         Assert.True(oTABLA_LEGAJOS.CONTABILIZAR_HORAS_EXTRAS("100"))
         Assert.Equal(1S, oTABLA_LEGAJOS.SELECT_CODIGO_CONVENIO("100"))
 
-        EnTransaccion(Sub(trs) oTABLA_LEGAJOS.UPDATE(trs, "100", "Pérez, Ana María", "20123456", TiposSexoENUM.Femenino, False, "A1", "", 1, TiposHorarioENUM.Flexible, 1, False, "Nota", True))
+        EnTransaccion(Sub(trs) oTABLA_LEGAJOS.UPDATE(trs, "100", "Pérez, Ana María", "20123456", TiposSexoENUM.Femenino, False, "A1", Nothing, 1, TiposHorarioENUM.Flexible, 1, False, "Nota", True))
         Assert.Equal("A1", oTABLA_LEGAJOS.CODIGO_AREA("100"))
+        Assert.Equal(DBNull.Value, Tabla("SELECT CODIGO_GRUPO FROM TABLA_LEGAJOS").Rows(0)(0))
         Assert.Equal(1S, oTABLA_LEGAJOS.SELECT_CODIGO_RELOJ("100"))
         Assert.Equal("Nota", oTABLA_LEGAJOS.SELECT_OBSERVACIONES("100"))
         Assert.False(oTABLA_LEGAJOS.EXPORTAR_NOVEDADES("100"))
@@ -212,6 +217,9 @@ Public Class AlroTroMovimientosTests
         Assert.Equal(CShort(horario), oTABLA_LEGAJOS_JORNADAS.CODIGO_HORARIO("100", dia))
         Assert.Equal(SHORT_VACIO, oTABLA_LEGAJOS_JORNADAS.CODIGO_HORARIO("100", dia.AddDays(1)))
         Assert.Equal("Mañana", oTABLA_LEGAJOS_JORNADAS.DESCRIPCION_HORARIO("100", dia))
+        EnTransaccion(Sub(trs) oTABLA_LEGAJOS_JORNADAS.UPDATE(trs, "100", dia.AddDays(1), TiposHorarioENUM.Fijo, CShort(horario), "Mañana", 7.5D, 1.5D, 10))
+        Assert.Equal(CShort(horario), oTABLA_LEGAJOS_JORNADAS.LEGAJO_HORARIO("100", dia.AddDays(1)))
+        Assert.Equal({7.5D, 1.5D}, {oTABLA_LEGAJOS_JORNADAS.HORAS_MINIMAS("100", dia.AddDays(1)), oTABLA_LEGAJOS_JORNADAS.SELECT_HORAS_EXTRAS_SIMPLES("100", dia.AddDays(1))})
 
         Dim filas = Tabla("SELECT * FROM TABLA_LEGAJOS_JORNADAS_TURNOS ORDER BY HORA_ENTRADA")
         Assert.Equal({dia.AddHours(8), dia.AddHours(13)}, filas.Rows.Cast(Of DataRow).Select(Function(r) CDate(r("HORA_ENTRADA"))))
@@ -297,20 +305,15 @@ Public Class AlroTroMovimientosTests
     End Sub
 
     <Fact>
-    Public Sub Jornadas_se_cuentan_y_quitan()
-        ' INSERT and UPDATE name HORAS_NORMALES and HORAS_SIMPLES, which CREATE does not make, so
-        ' the rows are written here with CREATE's own columns.
-        Dim ex = Assert.Throws(Of SqlException)(Sub() EnTransaccion(Sub(trs) oMOVIMIENTOS_JORNADAS.INSERT(trs, "100", dia, "Mañana", 8, 0, 0, 0, "")))
-        Assert.Equal(207, ex.Number)
+    Public Sub Jornadas_se_agregan_cambian_cuentan_y_quitan()
         EnTransaccion(Sub(trs)
                           AgregarLegajo(trs, "100")
-                          Using cmd As New SqlCommand("INSERT INTO MOVIMIENTOS_JORNADAS (LEGAJO, FECHA, DESCRIPCION_HORARIO, HORAS_N) VALUES (@L, @F, @D, 8)", trs.Connection, trs)
-                              cmd.Parameters.AddWithValue("@L", "100")
-                              cmd.Parameters.AddWithValue("@F", dia)
-                              cmd.Parameters.AddWithValue("@D", "Mañana")
-                              cmd.ExecuteNonQuery()
-                          End Using
+                          oMOVIMIENTOS_JORNADAS.INSERT(trs, "100", dia, "Mañana", 8, 1, 0, 0, "")
                       End Sub)
+        Assert.Equal(8.0F, Tabla("SELECT HORAS_N FROM MOVIMIENTOS_JORNADAS").Rows(0)(0))
+        EnTransaccion(Sub(trs) oMOVIMIENTOS_JORNADAS.UPDATE(trs, "100", dia, "Tarde", 7, 2, 0, 0, "cambio"))
+        Assert.Equal(2.0F, Tabla("SELECT HORAS_S FROM MOVIMIENTOS_JORNADAS").Rows(0)(0))
+        Assert.Equal("Tarde", oMOVIMIENTOS_JORNADAS.DESCRIPCION_HORARIO("100", dia))
         Assert.True(oMOVIMIENTOS_JORNADAS.EXISTE("100", dia))
         Assert.True(oMOVIMIENTOS_JORNADAS.EXISTE_LEGAJO("100"))
         Assert.Equal(1, oMOVIMIENTOS_JORNADAS.SELECT_COUNT())
