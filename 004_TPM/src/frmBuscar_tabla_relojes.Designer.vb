@@ -144,7 +144,7 @@ Partial Class frmBuscar_tabla_relojes
     Me.Panel3.Size = New System.Drawing.Size(36, 33)
     Me.Panel3.TabIndex = 10171
     '
-    'frmBuscar_tabla_calendarios
+    'frmBuscar_tabla_relojes
     '
     Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
     Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
@@ -155,9 +155,9 @@ Partial Class frmBuscar_tabla_relojes
     Me.Controls.Add(Me.StatusStrip1)
     Me.Controls.Add(Me.Panel1)
     Me.KeyPreview = True
-    Me.Name = "frmBuscar_tabla_calendarios"
+    Me.Name = "frmBuscar_tabla_relojes"
     Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterParent
-    Me.Text = "Calendarios"
+    Me.Text = "Relojes"
     Me.StatusStrip1.ResumeLayout(False)
     Me.StatusStrip1.PerformLayout()
     Me.Panel1.ResumeLayout(False)

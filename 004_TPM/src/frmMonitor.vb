@@ -301,8 +301,9 @@ Public Class frmMonitor
                 ds.FICHADAS.Rows.Add(dr)
 
                 ' Value is set before the increment, so it stays one record behind the count and
-                ' starts at 0.
-                BarraProgresoProgressBar1.Value = iconta
+                ' starts at 0. It stops at Maximum when the device holds more records than its
+                ' count gave, or when the count failed and left Maximum at 0.
+                BarraProgresoProgressBar1.Value = Math.Min(iconta, BarraProgresoProgressBar1.Maximum)
                 BarraProgresoProgressBar1.Refresh()
 
                 iconta = iconta + 1
@@ -418,6 +419,7 @@ Public Class frmMonitor
                 ' past each record.
                 Dim lpCurrent As Integer = ilpCurrent
 
+                Try
                 For i = 1 To bufLength
 
                     PCopyMemory(registro, ilpCurrent, CKT_DLL.CLOCKINGRECORDSIZE)
@@ -458,12 +460,14 @@ Public Class frmMonitor
 
                     iCurReadNum = iCurReadNum + 1
 
-                    BarraProgresoProgressBar1.Value = iCurReadNum
+                    BarraProgresoProgressBar1.Value = Math.Min(iCurReadNum, BarraProgresoProgressBar1.Maximum)
 
                 Next i
+                Finally
                 If lpCurrent <> 0 Then
                     CKT_DLL.CKT_FreeMemory(lpCurrent) 'After getting one memory block, you need to call this function to free it asap.
                 End If
+                End Try
 
             Loop While iReadNum <> 1
 
