@@ -3,12 +3,9 @@ Imports System.Runtime.InteropServices
 Imports AlroTro.mTipos
 Imports AlroTro.oTABLA_PARAMETROS
 Imports DrabeTor.oConfiguracionLocalTP_M
-Imports System.IO.Ports
 Imports AlroTro.oTABLA_RELOJES
-Imports zkemkeeper.CZKEMClass
 Imports System.Data.SqlClient
 Imports AlroTro.oMOVIMIENTOS_FICHADAS
-Imports AlroTro.mMOVIMIENTOS_FICHADAS
 Imports AlroTro.oTIPOS_RELOJ
 
 Public Class frmMonitor
@@ -21,9 +18,8 @@ Public Class frmMonitor
 
     Private axCZKEM1 As New zkemkeeper.CZKEM
     Private lista_relojes As List(Of Short)
-    Private ireloj As Short
 
-    Private Sub Form1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub frmMonitor_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
         NombreToolStripStatusLabel1.Text = NOMBRE_EMPRESA
 
@@ -64,7 +60,7 @@ Public Class frmMonitor
             If Not .CANCELADO AndAlso Not oConfiguracionLocalTP_M.LISTA_RELOJES.Contains(.CODIGO) Then
                 oConfiguracionLocalTP_M.LISTA_RELOJES = oConfiguracionLocalTP_M.LISTA_RELOJES.Concat({ .CODIGO}).ToList()
                 oConfiguracionLocalTP_M.Grabar()
-                Form1_Load(sender, e)
+                frmMonitor_Load(sender, e)
             End If
             .Dispose()
         End With
@@ -216,12 +212,12 @@ Public Class frmMonitor
         End If
 
         ' The device is disabled around each SDK command and re-enabled right after it.
-        axCZKEM1.EnableDevice(1, False)
+        axCZKEM1.EnableDevice(iMachineNumber, False)
         Dim ifichadas As Integer
         ' The count is used only as the progress bar maximum. If the query fails it stays 0, and
         ' the download still goes ahead.
         Dim estado_ok As Boolean = axCZKEM1.GetDeviceStatus(iMachineNumber, 6, ifichadas)
-        axCZKEM1.EnableDevice(1, True)
+        axCZKEM1.EnableDevice(iMachineNumber, True)
 
         If estado_ok = False Then
             axCZKEM1.GetLastError(iErrorCode)
@@ -237,9 +233,8 @@ Public Class frmMonitor
         Dim dia, mes, yr, Her, Min, Seg As Integer
         Dim davalor As Integer
         Dim iconta As Integer
-        Dim iante As New Windows.Forms.ListViewItem("Items", 0)
 
-        axCZKEM1.EnableDevice(1, False)
+        axCZKEM1.EnableDevice(iMachineNumber, False)
 
         Dim lectura_ok As Boolean = axCZKEM1.ReadGeneralLogData(iMachineNumber)
 
@@ -249,7 +244,7 @@ Public Class frmMonitor
             ss.Refresh()
         End If
 
-        axCZKEM1.EnableDevice(1, True)
+        axCZKEM1.EnableDevice(iMachineNumber, True)
 
         If lectura_ok = False Then
             axCZKEM1.Disconnect()
@@ -265,7 +260,7 @@ Public Class frmMonitor
 
         Dim ex As Exception = Nothing
 
-        axCZKEM1.EnableDevice(1, False)
+        axCZKEM1.EnableDevice(iMachineNumber, False)
 
         Try
 
@@ -322,7 +317,7 @@ Public Class frmMonitor
             ex = exex
         End Try
 
-        axCZKEM1.EnableDevice(1, True)
+        axCZKEM1.EnableDevice(iMachineNumber, True)
 
         axCZKEM1.Disconnect()
 
@@ -368,7 +363,6 @@ Public Class frmMonitor
         End If
 
         Dim iTotRecs As Integer
-        Dim sSerialNumber As String
         Dim lRet As Integer
 
         Dim lBuffer As Integer
@@ -424,8 +418,6 @@ Public Class frmMonitor
 
                     PCopyMemory(registro, ilpCurrent, CKT_DLL.CLOCKINGRECORDSIZE)
                     ilpCurrent = ilpCurrent + CKT_DLL.CLOCKINGRECORDSIZE
-
-                    sSerialNumber = registro.PersonID.ToString()
 
                     ' The time bytes are decoded with the system default code page and parsed with
                     ' the current culture.
@@ -498,7 +490,7 @@ Public Class frmMonitor
         BarraProgresoProgressBar1.Refresh()
         txtProgreso.Text = "Grabando las fichadas nuevas ..."
 
-        Dim ficahdas_registradas = 0
+        Dim fichadas_registradas = 0
 
         Using CN As New SqlClient.SqlConnection(AlroTro.Module1.CADENA_CONEXION_SQLSERVER)
 
@@ -523,7 +515,7 @@ Public Class frmMonitor
                             If dr.EXISTE = False Then
 
                                 AlroTro.oMOVIMIENTOS_FICHADAS.INSERT(TR, dr.LEGAJO, dr.FECHA_HORA, dr.TIPO_FICHADA, TiposRegistroFichadaENUM.Automatico, "")
-                                ficahdas_registradas = ficahdas_registradas + 1
+                                fichadas_registradas = fichadas_registradas + 1
                             End If
 
                         End If
@@ -562,7 +554,7 @@ Public Class frmMonitor
 
         ' This reports the inserted rows against every row downloaded, including those already on
         ' record.
-        TextoProcesoToolStripStatusLabel3.Text = ficahdas_registradas & " fichadas nuevas de " & ds.FICHADAS.Rows.Count & " fichadas en el dispositivo a las " & Format(DateTime.Now, "HH:mm")
+        TextoProcesoToolStripStatusLabel3.Text = fichadas_registradas & " fichadas nuevas de " & ds.FICHADAS.Rows.Count & " fichadas en el dispositivo a las " & Format(DateTime.Now, "HH:mm")
         ss.Refresh()
 
         txtProgreso.Text = ""

@@ -25,7 +25,7 @@ Public Class frmPaths
         Next
     End Sub
 
-    Private Sub frmBuscar_listas_precios_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
+    Private Sub frmPaths_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
         If e.KeyCode = Keys.F12 Then
             lv_Click(sender, e)
         ElseIf e.KeyCode = Keys.Escape Then
