@@ -181,7 +181,7 @@ Public Class oMOVIMIENTOS_LICENCIAS
                 Else
                     ' -32768, the smallest Short, signals that no leave covers the day. Callers
                     ' must test for this value rather than for 0.
-                    Return -32768
+                    Return mTipos.SHORT_VACIO
                 End If
             End Using
         End Using

@@ -67,7 +67,7 @@ Public Class oTABLA_LEGAJOS
             End If
             ' -32768 (Short.MinValue) stands for no clock and is stored as NULL.
             ' SELECT_CODIGO_RELOJ turns NULL back into -32768.
-            If codigo_reloj <> -32768 Then
+            If codigo_reloj <> mTipos.SHORT_VACIO Then
                 cmd.Parameters.AddWithValue("@CODIGO_RELOJ", codigo_reloj)
             Else
                 cmd.Parameters.AddWithValue("@CODIGO_RELOJ", DBNull.Value)
@@ -104,7 +104,7 @@ Public Class oTABLA_LEGAJOS
             Else
                 cmd.Parameters.AddWithValue("@CODIGO_GRUPO", DBNull.Value)
             End If
-            If codigo_reloj <> -32768 Then
+            If codigo_reloj <> mTipos.SHORT_VACIO Then
                 cmd.Parameters.AddWithValue("@CODIGO_RELOJ", codigo_reloj)
             Else
                 cmd.Parameters.AddWithValue("@CODIGO_RELOJ", DBNull.Value)
@@ -260,10 +260,10 @@ Public Class oTABLA_LEGAJOS
                     If dr(0) IsNot DBNull.Value Then
                         resultado = CShort(dr(0))
                     Else
-                        resultado = -32768
+                        resultado = mTipos.SHORT_VACIO
                     End If
                 Else
-                    resultado = -32768
+                    resultado = mTipos.SHORT_VACIO
                 End If
                 dr.Close()
                 Return resultado
@@ -332,7 +332,7 @@ Public Class oTABLA_LEGAJOS
                 If obj IsNot DBNull.Value Then
                     Return CShort(obj)
                 Else
-                    Return -32768
+                    Return mTipos.SHORT_VACIO
                 End If
             End Using
         End Using

@@ -43,10 +43,10 @@ Public Class oTIPOS_ALGORITMO_FLEXIBLE
     ''' </summary>
     Public Shared ReadOnly Property DESCRIPCION(ByVal tipo As mTipos.TiposAlgoritmosFlexibleENUM) As String
         Get
-            Using cnSQLCMSReplicacion As New SqlClient.SqlConnection(CADENA_CONEXION_SQLSERVER)
-                cnSQLCMSReplicacion.Open()
+            Using cnn As New SqlClient.SqlConnection(CADENA_CONEXION_SQLSERVER)
+                cnn.Open()
 
-                Using cmdSelect As New SqlClient.SqlCommand("SELECT DESCRIPCION FROM TIPOS_ALGORITMO_FLEXIBLE WHERE TIPO = @TIPO", cnSQLCMSReplicacion)
+                Using cmdSelect As New SqlClient.SqlCommand("SELECT DESCRIPCION FROM TIPOS_ALGORITMO_FLEXIBLE WHERE TIPO = @TIPO", cnn)
                     cmdSelect.Parameters.AddWithValue("@TIPO", tipo)
                     Dim rd As SqlClient.SqlDataReader = cmdSelect.ExecuteReader
                     If rd.Read Then
@@ -65,10 +65,10 @@ Public Class oTIPOS_ALGORITMO_FLEXIBLE
     ''' </summary>
     Public Shared ReadOnly Property COMENTARIOS(ByVal tipo As mTipos.TiposAlgoritmosFlexibleENUM) As String
         Get
-            Using cnSQLCMSReplicacion As New SqlClient.SqlConnection(CADENA_CONEXION_SQLSERVER)
-                cnSQLCMSReplicacion.Open()
+            Using cnn As New SqlClient.SqlConnection(CADENA_CONEXION_SQLSERVER)
+                cnn.Open()
 
-                Using cmdSelect As New SqlClient.SqlCommand("SELECT COMENTARIOS FROM TIPOS_ALGORITMO_FLEXIBLE WHERE TIPO = @TIPO", cnSQLCMSReplicacion)
+                Using cmdSelect As New SqlClient.SqlCommand("SELECT COMENTARIOS FROM TIPOS_ALGORITMO_FLEXIBLE WHERE TIPO = @TIPO", cnn)
                     cmdSelect.Parameters.AddWithValue("@TIPO", tipo)
                     Dim rd As SqlClient.SqlDataReader = cmdSelect.ExecuteReader
                     If rd.Read Then

@@ -34,10 +34,10 @@ Public Class oTIPOS_DIA_SEMANA
 
     Public Shared ReadOnly Property DESCRIPCION(ByVal tipo As mTipos.TiposDiaSemanaENUM) As String
         Get
-            Using cnSQLCMSReplicacion As New SqlClient.SqlConnection(CADENA_CONEXION_SQLSERVER)
-                cnSQLCMSReplicacion.Open()
+            Using cnn As New SqlClient.SqlConnection(CADENA_CONEXION_SQLSERVER)
+                cnn.Open()
 
-                Using cmdSelect As New SqlClient.SqlCommand("SELECT DESCRIPCION FROM TIPOS_DIA_SEMANA WHERE TIPO = " & tipo, cnSQLCMSReplicacion)
+                Using cmdSelect As New SqlClient.SqlCommand("SELECT DESCRIPCION FROM TIPOS_DIA_SEMANA WHERE TIPO = " & tipo, cnn)
                     ' The code must have a row: ExecuteScalar returns Nothing otherwise and
                     ' ToString then throws. A NULL description gives an empty string.
                     DESCRIPCION = cmdSelect.ExecuteScalar.ToString

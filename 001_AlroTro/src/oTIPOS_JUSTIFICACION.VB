@@ -31,10 +31,10 @@ Public Class oTIPOS_JUSTIFICACION
 
     Public Shared ReadOnly Property DESCRIPCION(ByVal tipo As mTipos.TiposJustificacionENUM) As String
         Get
-            Using cnSQLCMSReplicacion As New SqlClient.SqlConnection(CADENA_CONEXION_SQLSERVER)
-                cnSQLCMSReplicacion.Open()
+            Using cnn As New SqlClient.SqlConnection(CADENA_CONEXION_SQLSERVER)
+                cnn.Open()
 
-                Using cmdSelect As New SqlClient.SqlCommand("SELECT DESCRIPCION FROM TIPOS_JUSTIFICACION WHERE TIPO = " & tipo, cnSQLCMSReplicacion)
+                Using cmdSelect As New SqlClient.SqlCommand("SELECT DESCRIPCION FROM TIPOS_JUSTIFICACION WHERE TIPO = " & tipo, cnn)
                     Dim rd As SqlClient.SqlDataReader = cmdSelect.ExecuteReader
                     If rd.Read Then
                         DESCRIPCION = rd(0).ToString

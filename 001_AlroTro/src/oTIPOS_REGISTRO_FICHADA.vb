@@ -40,10 +40,10 @@ Public Class oTIPOS_REGISTRO_FICHADA
     ''' </summary>
     Public Shared ReadOnly Property DESCRIPCION(ByVal tipo As mTipos.TiposRegistroFichadaENUM) As String
         Get
-            Using cnSQLCMSReplicacion As New SqlClient.SqlConnection(CADENA_CONEXION_SQLSERVER)
-                cnSQLCMSReplicacion.Open()
+            Using cnn As New SqlClient.SqlConnection(CADENA_CONEXION_SQLSERVER)
+                cnn.Open()
 
-                Using cmdSelect As New SqlClient.SqlCommand("SELECT DESCRIPCION FROM TIPOS_REGISTRO_FICHADA WHERE TIPO = @TIPO", cnSQLCMSReplicacion)
+                Using cmdSelect As New SqlClient.SqlCommand("SELECT DESCRIPCION FROM TIPOS_REGISTRO_FICHADA WHERE TIPO = @TIPO", cnn)
                     cmdSelect.Parameters.AddWithValue("@TIPO", tipo)
                     Dim rd As SqlClient.SqlDataReader = cmdSelect.ExecuteReader
                     If rd.Read Then

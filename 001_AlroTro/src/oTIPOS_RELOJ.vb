@@ -35,12 +35,12 @@ Public Class oTIPOS_RELOJ
 
     Public Shared ReadOnly Property DESCRIPCION(ByVal tipo As mTipos.TiposRelojENUM) As String
         Get
-            Using cnSQLCMSReplicacion As New SqlClient.SqlConnection(CADENA_CONEXION_SQLSERVER)
-                cnSQLCMSReplicacion.Open()
+            Using cnn As New SqlClient.SqlConnection(CADENA_CONEXION_SQLSERVER)
+                cnn.Open()
 
                 ' CShort puts the code into the SQL text as a number matching the SMALLINT column;
                 ' a missing code returns an empty string.
-                Using cmdSelect As New SqlClient.SqlCommand("SELECT DESCRIPCION FROM TIPOS_RELOJ WHERE TIPO = " & CShort(tipo), cnSQLCMSReplicacion)
+                Using cmdSelect As New SqlClient.SqlCommand("SELECT DESCRIPCION FROM TIPOS_RELOJ WHERE TIPO = " & CShort(tipo), cnn)
                     Dim rd As SqlClient.SqlDataReader = cmdSelect.ExecuteReader
                     If rd.Read Then
                         DESCRIPCION = rd(0).ToString

@@ -36,12 +36,12 @@ Public Class oTIPOS_SEXO
     Public Shared ReadOnly Property DESCRIPCION(ByVal tipo As mTipos.TiposSexoENUM) As String
         Get
             ' Uses its own connection, so it takes no part in any caller's transaction.
-            Using cnSQLCMSReplicacion As New SqlClient.SqlConnection(CADENA_CONEXION_SQLSERVER)
-                cnSQLCMSReplicacion.Open()
+            Using cnn As New SqlClient.SqlConnection(CADENA_CONEXION_SQLSERVER)
+                cnn.Open()
 
                 ' Concatenating the enum puts its numeric value, not its name, into the SQL text;
                 ' no row gives an empty string.
-                Using cmdSelect As New SqlClient.SqlCommand("SELECT DESCRIPCION FROM TIPOS_SEXO WHERE TIPO = " & tipo, cnSQLCMSReplicacion)
+                Using cmdSelect As New SqlClient.SqlCommand("SELECT DESCRIPCION FROM TIPOS_SEXO WHERE TIPO = " & tipo, cnn)
                     Dim rd As SqlClient.SqlDataReader = cmdSelect.ExecuteReader
                     If rd.Read Then
                         DESCRIPCION = rd(0).ToString
