@@ -1,7 +1,8 @@
 Imports AlroTro
 
 ''' <summary>
-''' Jobs 14-24 of AlroTro, each on a fresh database of the SQL Server stand-in.
+''' AlroTro's schedules, calendars, code tables, employees and movements, each on a fresh database
+''' of the SQL Server stand-in.
 ''' </summary>
 Public Class AlroTroMovimientosTests
 

@@ -1,7 +1,8 @@
 Imports AlroTro
 
 ''' <summary>
-''' Jobs 8-13 and 25 of AlroTro, each on a fresh database of the SQL Server stand-in.
+''' AlroTro's connection, administration, schema changes, lookup tables, settings, clocks and
+''' version, each on a fresh database of the SQL Server stand-in.
 ''' </summary>
 Public Class AlroTroTests
 

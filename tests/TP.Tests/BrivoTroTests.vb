@@ -2,7 +2,8 @@ Imports System.Windows.Forms
 Imports BrivoTro
 
 ''' <summary>
-''' Jobs 26-28. There is no key here: the driver's stand-in answers every command with status 00002.
+''' BrivoTro's connection, key commands and optional features. There is no key here: the driver's
+''' stand-in answers every command with status 00002.
 ''' </summary>
 Public Class BrivoTroTests
 

@@ -1,7 +1,7 @@
 Imports DrabeTor
 
 ''' <summary>
-''' Jobs 29-30, each in a fresh folder.
+''' DrabeTor's paths file and TP-M's local settings, each in a fresh folder.
 ''' </summary>
 Public Class DrabeTorTests
 

@@ -4,7 +4,7 @@ Imports DrabeTor
 Imports TP_M
 
 ''' <summary>
-''' Jobs 1-7 of TP-M, on a fresh database of the SQL Server stand-in with its two clocks (1: ZK at
+''' TP-M from its start, on a fresh database of the SQL Server stand-in with its two clocks (1: ZK at
 ''' 127.0.0.1:4370; 2: Anviz at localhost with no port), and clock device files in a fresh folder.
 ''' </summary>
 Public Class TPMTests
